@@ -1,4 +1,3 @@
-Imports Microsoft.DirectX
 Imports Microsoft.DirectX.Direct3D
 
 Public Module Grafica
