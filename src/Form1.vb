@@ -26,9 +26,9 @@ Partial Public Class Form1
     End Sub
     'ecco i parametri che utlizzeremo
     Dim sideFade As Single = 18.6
-    Dim sideFadeSharpnessas As Single = 0.05
-    Dim wobbleScaleas As Single = 0.03
-    Dim burnSpeedas As Single = 0.57
+    Dim sideFadeSharpness As Single = 0.05
+    Dim wobbleScale As Single = 0.03
+    Dim burnSpeed As Single = 0.57
     Dim randomnessRate As Single = 0.24
     Dim yFade As Single = 0.6
     Dim xScale As Single = 1.5
@@ -73,9 +73,9 @@ Partial Public Class Form1
             ' components.
             device.SetPixelShaderConstant(0, New Single() {frame, frame, frame, frame})
             device.SetPixelShaderConstant(1, New Single() {sideFade, sideFade, sideFade, sideFade})
-            device.SetPixelShaderConstant(2, New Single() {sideFadeSharpnessas, sideFadeSharpnessas, sideFadeSharpnessas, sideFadeSharpnessas})
-            device.SetPixelShaderConstant(3, New Single() {wobbleScaleas, wobbleScaleas, wobbleScaleas, wobbleScaleas})
-            device.SetPixelShaderConstant(4, New Single() {burnSpeedas, burnSpeedas, burnSpeedas, burnSpeedas})
+            device.SetPixelShaderConstant(2, New Single() {sideFadeSharpness, sideFadeSharpness, sideFadeSharpness, sideFadeSharpness})
+            device.SetPixelShaderConstant(3, New Single() {wobbleScale, wobbleScale, wobbleScale, wobbleScale})
+            device.SetPixelShaderConstant(4, New Single() {burnSpeed, burnSpeed, burnSpeed, burnSpeed})
             device.SetPixelShaderConstant(5, New Single() {randomnessRate, randomnessRate, randomnessRate, randomnessRate})
             device.SetPixelShaderConstant(6, New Single() {yFade, yFade, yFade, yFade})
             device.SetPixelShaderConstant(7, New Single() {xScale, xScale, xScale, xScale})
@@ -85,11 +85,11 @@ Partial Public Class Form1
                 Case 0
                     s = "sideFade " & Decimal.Round(CDec(sideFade), 2)
                 Case 1
-                    s = "sideFadeSharpnessas " & Decimal.Round(CDec(sideFadeSharpnessas), 2)
+                    s = "sideFadeSharpnessas " & Decimal.Round(CDec(sideFadeSharpness), 2)
                 Case 2
-                    s = "wobbleScaleas " & Decimal.Round(CDec(wobbleScaleas), 2)
+                    s = "wobbleScaleas " & Decimal.Round(CDec(wobbleScale), 2)
                 Case 3
-                    s = "burnSpeedas " & Decimal.Round(CDec(burnSpeedas), 2)
+                    s = "burnSpeedas " & Decimal.Round(CDec(burnSpeed), 2)
                 Case 4
                     s = "randomnessRate " & Decimal.Round(CDec(randomnessRate), 2)
                 Case 5
@@ -133,11 +133,11 @@ Partial Public Class Form1
                     Case 0
                         sideFade -= 0.1
                     Case 1
-                        sideFadeSharpnessas -= 0.01
+                        sideFadeSharpness -= 0.01
                     Case 2
-                        wobbleScaleas -= 0.01
+                        wobbleScale -= 0.01
                     Case 3
-                        burnSpeedas -= 0.01
+                        burnSpeed -= 0.01
                     Case 4
                         randomnessRate -= 0.01
                     Case 5
@@ -152,11 +152,11 @@ Partial Public Class Form1
                     Case 0
                         sideFade += 0.1
                     Case 1
-                        sideFadeSharpnessas += 0.01
+                        sideFadeSharpness += 0.01
                     Case 2
-                        wobbleScaleas += 0.01
+                        wobbleScale += 0.01
                     Case 3
-                        burnSpeedas += 0.01
+                        burnSpeed += 0.01
                     Case 4
                         randomnessRate += 0.01
                     Case 5
