@@ -16,8 +16,8 @@ Partial Public Class Form1
 
     Dim v(5) As CustomVertex.TransformedTextured
     Dim pShad As PixelShader
-    Dim t1 As Texture
-    Dim t2 As VolumeTexture
+    Dim flame As Texture
+    Dim noise As VolumeTexture
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' The device must exist before mainLoop starts, because mainLoop uses it straight away.
         creaSchermo(0, 0, 0, Me.Handle, True, False, 0, True)
@@ -52,12 +52,12 @@ Partial Public Class Form1
             v(5) = New CustomVertex.TransformedTextured(0, .Height, 0, 1, 1, -1)
         End With
         pShad = CompilaPixelShader(AppPath() & "\fire.txt", "main", "ps_2_0")
-        t1 = TextureLoader.FromFile(device, AppPath() & "\flame.tga")
-        t2 = TextureLoader.FromVolumeFile(device, AppPath() & "\noise.dds")
+        flame = TextureLoader.FromFile(device, AppPath() & "\flame.tga")
+        noise = TextureLoader.FromVolumeFile(device, AppPath() & "\noise.dds")
         ' The flame texture goes on stage 1 and the noise volume on stage 0, so the shader's
         ' samplers must use the same indices.
-        device.SetTexture(1, t1)
-        device.SetTexture(0, t2)
+        device.SetTexture(1, flame)
+        device.SetTexture(0, noise)
         device.PixelShader = pShad
         'attivo la scritta che appare sullo schermo
         f = creaFont(New System.Drawing.Font("Arial", 12))
